@@ -1,0 +1,67 @@
+Imports System.IO
+Imports System.Threading
+
+''' <summary>
+''' Runs a test's WinForms work on a thread of its own: the program's default forms belong to the
+''' thread that first touches them, so each test gets new ones. Message boxes that the program shows
+''' are answered by a timer on that thread.
+''' </summary>
+Friend Module Ui
+
+    ''' <summary>app_path as the program sets it: the folder of sm_startup.exe.</summary>
+    Friend ReadOnly app_dir As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c) & "/"
+
+    Friend Sub Run(body As Action)
+        Dim err As Exception = Nothing
+        Dim t As New Thread(Sub()
+                                Try
+                                    body()
+                                Catch ex As Exception
+                                    err = ex
+                                End Try
+                            End Sub)
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        t.Join()
+        If err IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(err).Throw()
+    End Sub
+
+    ''' <summary>Pumps the thread's messages until cond holds; False after 30 seconds.</summary>
+    Friend Function WaitFor(cond As Func(Of Boolean)) As Boolean
+        Dim limit As Date = Now.AddSeconds(30)
+        Do Until cond()
+            If Now > limit Then Return False
+            Application.DoEvents()
+            Thread.Sleep(10)
+        Loop
+        Return True
+    End Function
+
+    ''' <summary>Runs body and answers each message box it shows with reply; returns their captions.</summary>
+    Friend Function Boxes(body As Action, Optional reply As DialogResult = DialogResult.OK) As List(Of String)
+        Dim seen As New List(Of String)
+        Dim answered As New HashSet(Of Form)
+        Using tm As New Windows.Forms.Timer With {.Interval = 50}
+            AddHandler tm.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms
+                                        If f.GetType().Name = "MessageBoxForm" AndAlso answered.Add(f) Then
+                                            seen.Add(f.Text)
+                                            f.DialogResult = reply
+                                        End If
+                                    Next
+                                End Sub
+            tm.Start()
+            body()
+        End Using
+        Return seen
+    End Function
+
+    ''' <summary>Removes the files that sign-on reads and writes beside the program.</summary>
+    Friend Sub Clean()
+        For Each name In {"smlic.lic", "reject.log", "sm_startup.ini", "appxm.ini", "lic_valid.txt", "usr_log.txt",
+                          "statman.exe", "sm_update.exe", "args.txt", "shell32.log"}
+            File.Delete(app_dir & name)
+        Next
+    End Sub
+
+End Module
