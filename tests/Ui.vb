@@ -43,7 +43,7 @@ Friend Module Ui
         Dim answered As New HashSet(Of Form)
         Using tm As New Windows.Forms.Timer With {.Interval = 50}
             AddHandler tm.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
                                         If f.GetType().Name = "MessageBoxForm" AndAlso answered.Add(f) Then
                                             seen.Add(f.Text)
                                             f.DialogResult = reply
