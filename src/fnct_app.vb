@@ -79,8 +79,8 @@ Module fnct_app
 
     Function Init_Str(ByVal CNT As Short) As String
         Dim i As Short
-        Init_Str = " "
-        For i = 2 To CNT
+        Init_Str = ""
+        For i = 1 To CNT
             Init_Str = Init_Str + " "
         Next i
     End Function
