@@ -69,7 +69,7 @@ Public Class ContactInfo
         Dim x_user_email As String = "news@calritec.example"
         Dim x_user_smtp_pw As String = "<SMTP_PASSWORD>"
 
-        Dim x_mail_Host As String = "smtp.office365.com"
+        Dim x_mail_Host As String = If(Environment.GetEnvironmentVariable("SM_MAIL_HOST"), "smtp.office365.com")
 
         Dim x_mail_Subject As String = ""
         Dim x_mail_Msg As String = ""

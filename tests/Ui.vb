@@ -64,4 +64,14 @@ Friend Module Ui
         Next
     End Sub
 
+    ''' <summary>Writes smlic.lic beside the program with the program's own Local_Lic_IO(1).</summary>
+    Friend Sub WriteLicence(licensee As String, Optional expdate As String = "", Optional offdays As Short = 0,
+                            Optional datetime As String = "")
+        Dim lic As New sm_startup.Lic_Dat With {.licensee = licensee, .folder = "1234", .username = "0", .node_cnt = 3,
+            .expdate = expdate, .offdays = offdays, .datetime = datetime, .opt = {0, 0, 0, 0}}
+        sm_startup.app_path = app_dir
+        sm_startup.ver_no_lic = sm_startup.verno_lic_bin
+        Assert.Equal(0S, sm_startup.Local_Lic_IO(1, lic))
+    End Sub
+
 End Module
