@@ -56,6 +56,11 @@ Friend Module Ui
         Return seen
     End Function
 
+    ''' <summary>A click on a control that has no PerformClick, such as a Label.</summary>
+    Friend Sub Click(c As Control)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+    End Sub
+
     ''' <summary>Removes the files that sign-on reads and writes beside the program.</summary>
     Friend Sub Clean()
         For Each name In {"smlic.lic", "reject.log", "sm_startup.ini", "appxm.ini", "lic_valid.txt", "usr_log.txt",
