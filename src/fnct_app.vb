@@ -1290,12 +1290,14 @@ end_sub1:
                     rtrn = -20
                 End If
             End Using
-            Using archive = ZipFile.Open(app_path & file_name, ZipArchiveMode.Read)
-                If archive.Entries.Count <= 0 Then
-                    reject_msg = reject_msg & vbLf & file_name
-                    rtrn = -22
-                End If
-            End Using
+            If rtrn = 0 Then
+                Using archive = ZipFile.Open(app_path & file_name, ZipArchiveMode.Read)
+                    If archive.Entries.Count <= 0 Then
+                        reject_msg = reject_msg & vbLf & file_name
+                        rtrn = -22
+                    End If
+                End Using
+            End If
         Catch ex As Exception
             reject_msg = reject_msg & vbLf & file_name
             reject_msg = reject_msg & vbLf & ex.GetBaseException().Message
