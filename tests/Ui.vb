@@ -61,6 +61,12 @@ Friend Module Ui
         GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
     End Sub
 
+    ''' <summary>Writes an executable shell script beside the program, standing for one that it starts.</summary>
+    Friend Sub WriteScript(name As String, body As String)
+        File.WriteAllText(app_dir & name, "#!/bin/sh" & vbLf & body & vbLf)
+        Diagnostics.Process.Start("chmod", "+x " & app_dir & name).WaitForExit()
+    End Sub
+
     ''' <summary>Removes the files that sign-on reads and writes beside the program.</summary>
     Friend Sub Clean()
         For Each name In {"smlic.lic", "reject.log", "sm_startup.ini", "appxm.ini", "lic_valid.txt", "usr_log.txt",
