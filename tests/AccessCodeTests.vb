@@ -10,9 +10,7 @@ Public Class AccessCodeTests
     Public Sub RefusedCodes_KeepTheFormOpenAndWriteNothing()
         Ui.Run(Sub()
                    Clean()
-                   Dim f = Forms.StartUp
-                   f.Show()
-                   Assert.True(WaitFor(Function() f.CMD_CON_MEN.Visible))
+                   Dim f = ShowStartUp()
                    f.CMD_CON_MEN.PerformClick()
                    f.menu_access_code.PerformClick()
                    Dim a = Forms.AccessCode

@@ -23,9 +23,7 @@ Public Class ContactInfoTests
             Ui.Run(Sub()
                        Clean()
                        WriteLicence("Acme Gas")
-                       Dim f = Forms.StartUp
-                       f.Show()
-                       Assert.True(WaitFor(Function() f.cmd_join.Enabled))
+                       Dim f = ShowStartUp()
                        Dim fill As New Windows.Forms.Timer With {.Interval = 100}
                        AddHandler fill.Tick, Sub()
                                                  Dim c = Forms.ContactInfo

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports sm_startup.My.MyProject
 
 Public Class OrderLinkTests
 
@@ -16,9 +15,8 @@ Public Class OrderLinkTests
         Ui.Run(Sub()
                    Clean()
                    WriteLicence("DEMONSTRATION")
-                   Dim f = Forms.StartUp
-                   f.Show()
-                   Assert.True(WaitFor(Function() f.lbl_user.Text.Contains("Evaluation Period Expired")))
+                   Dim f = ShowStartUp()
+                   Assert.Contains("Evaluation Period Expired", f.lbl_user.Text)
                    Assert.Contains("sales@vendor.example", f.lbl_user.Text)
                    Click(f.lbl_user)
                    f.lbl_user.Text = "Licensed To: Acme Gas"

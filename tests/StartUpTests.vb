@@ -1,5 +1,4 @@
 Imports System.IO
-Imports sm_startup.My.MyProject
 
 Public Class StartUpTests
 
@@ -7,9 +6,8 @@ Public Class StartUpTests
     Public Sub SignOn_WithoutLicenceFile_OffersRetry()
         Ui.Run(Sub()
                    Clean()
-                   Dim f = Forms.StartUp
-                   f.Show()
-                   Assert.True(WaitFor(Function() f.cmd_continue.Text = "&Retry..."))
+                   Dim f = ShowStartUp()
+                   Assert.Equal("&Retry...", f.cmd_continue.Text)
                    Assert.Equal("Unable To Detect Local License File...", f.lbl_msg.Text)
                    Assert.True(f.CMD_CON_MEN.Visible)
                    Assert.Contains("Error Code: -30", File.ReadAllText(app_dir & "reject.log"))
@@ -21,9 +19,7 @@ Public Class StartUpTests
     Public Sub Retry_RunsSignOnAgain()
         Ui.Run(Sub()
                    Clean()
-                   Dim f = Forms.StartUp
-                   f.Show()
-                   Assert.True(WaitFor(Function() f.cmd_continue.Text = "&Retry..."))
+                   Dim f = ShowStartUp()
                    WriteLicence("TRAINING", expdate:="01/01/2020")
                    f.cmd_continue.PerformClick()
                    Assert.True(WaitFor(Function() f.lbl_user.Text = "Training License" & vbLf & "Expired" & vbLf))
@@ -39,9 +35,7 @@ Public Class StartUpTests
                    Clean()
                    WriteScript("statman.exe", "printf '%s\n' ""$@"" > " & app_dir & "args.txt")
                    WriteLicence("AcmeGas")
-                   Dim f = Forms.StartUp
-                   f.Show()
-                   Assert.True(WaitFor(Function() f.cmd_join.Enabled))
+                   Dim f = ShowStartUp()
                    f.cmd_continue.Tag = 0
                    f.cmd_continue.PerformClick()
                    Assert.True(f.IsDisposed)
@@ -55,9 +49,7 @@ Public Class StartUpTests
                    Clean()
                    WriteScript("sm_update.exe", "touch " & app_dir & "args.txt")
                    WriteLicence("Acme Gas")
-                   Dim f = Forms.StartUp
-                   f.Show()
-                   Assert.True(WaitFor(Function() f.cmd_join.Enabled))
+                   Dim f = ShowStartUp()
                    For Each name In {"lic_valid.txt", "usr_log.txt"}
                        File.WriteAllText(app_dir & name, "")
                    Next
@@ -78,9 +70,7 @@ Public Class StartUpTests
         Ui.Run(Sub()
                    Clean()
                    WriteLicence("Acme Gas")
-                   Dim f = Forms.StartUp
-                   f.Show()
-                   Assert.True(WaitFor(Function() f.cmd_join.Enabled))
+                   Dim f = ShowStartUp()
                    Assert.Equal("Unable To Connect To License Server" & vbLf & "Check Your Internet Connection...", f.lbl_msg.Text)
                    Assert.Contains("Error Code: -1" & vbCrLf, File.ReadAllText(app_dir & "reject.log"))
                    f.Close()
@@ -89,9 +79,8 @@ Public Class StartUpTests
                    Clean()
                    WriteLicence("Acme Gas", offdays:=5, datetime:="01/01/2020")
                    File.WriteAllText(app_dir & "appxm.ini", "1")
-                   f = Forms.StartUp
-                   f.Show()
-                   Assert.True(WaitFor(Function() f.lbl_user.Text.Contains("Offline License Expired")))
+                   f = ShowStartUp()
+                   Assert.Contains("Offline License Expired", f.lbl_user.Text)
                    Assert.Equal("An Internet Connection Is Required To Validate License...", f.lbl_msg.Text)
                    Assert.Contains("Error Code: -34", File.ReadAllText(app_dir & "reject.log"))
                    f.Close()

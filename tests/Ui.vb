@@ -56,6 +56,14 @@ Friend Module Ui
         Return seen
     End Function
 
+    ''' <summary>Shows the thread's default StartUp window and waits until its sign-on has ended.</summary>
+    Friend Function ShowStartUp() As sm_startup.StartUp
+        Dim f = sm_startup.My.MyProject.Forms.StartUp
+        f.Show()
+        Assert.True(WaitFor(Function() f.cmd_close.Enabled))
+        Return f
+    End Function
+
     ''' <summary>A click on a control that has no PerformClick, such as a Label.</summary>
     Friend Sub Click(c As Control)
         GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
