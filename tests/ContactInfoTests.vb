@@ -56,25 +56,29 @@ Public Class ContactInfoTests
     Public Sub ComposeEmail_RefusesBadEntries_AndReportsNoServer()
         Dim server As New SmtpStub(mail_dir)
         server.Start()
-        Ui.Run(Sub()
-                   Dim c = Forms.ContactInfo
-                   c.Show()
-                   Dim result As Short
-                   For Each t In {({"", "Lee", "ann@example.org", "-1"}), ({"Ann", " ", "ann@example.org", "-2"}),
-                                  ({"Ann", "Lee", "ann@example", "-3"})}
-                       c.dat_first.Text = t(0)
-                       c.dat_last.Text = t(1)
-                       c.dat_email.Text = t(2)
-                       Assert.Equal({"StationManagerError..."}, Boxes(Sub() result = c.Compose_Email()))
-                       Assert.Equal(CShort(t(3)), result)
-                   Next
-                   Assert.Empty(Directory.GetFiles(mail_dir))
-                   server.Stop()
-                   c.dat_email.Text = "ann@example.org"
-                   Assert.Equal({"Email Error..."}, Boxes(Sub() result = c.Compose_Email()))
-                   Assert.Equal(-6S, result)
-                   c.Close()
-               End Sub)
+        Try
+            Ui.Run(Sub()
+                       Dim c = Forms.ContactInfo
+                       c.Show()
+                       Dim result As Short
+                       For Each t In {({"", "Lee", "ann@example.org", "-1"}), ({"Ann", " ", "ann@example.org", "-2"}),
+                                      ({"Ann", "Lee", "ann@example", "-3"})}
+                           c.dat_first.Text = t(0)
+                           c.dat_last.Text = t(1)
+                           c.dat_email.Text = t(2)
+                           Assert.Equal({"StationManagerError..."}, Boxes(Sub() result = c.Compose_Email()))
+                           Assert.Equal(CShort(t(3)), result)
+                       Next
+                       Assert.Empty(Directory.GetFiles(mail_dir))
+                       server.Stop()
+                       c.dat_email.Text = "ann@example.org"
+                       Assert.Equal({"Email Error..."}, Boxes(Sub() result = c.Compose_Email()))
+                       Assert.Equal(-6S, result)
+                       c.Close()
+                   End Sub)
+        Finally
+            server.Stop()
+        End Try
     End Sub
 
     <Fact>
