@@ -37,8 +37,8 @@ Friend Module Ui
         Return True
     End Function
 
-    ''' <summary>Runs body and answers each message box it shows with reply; returns their captions.</summary>
-    Friend Function Boxes(body As Action, Optional reply As DialogResult = DialogResult.OK) As List(Of String)
+    ''' <summary>Runs body and closes each message box it shows with OK; returns their captions.</summary>
+    Friend Function Boxes(body As Action) As List(Of String)
         Dim seen As New List(Of String)
         Dim answered As New HashSet(Of Form)
         Using tm As New Windows.Forms.Timer With {.Interval = 50}
@@ -46,7 +46,7 @@ Friend Module Ui
                                     For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
                                         If f.GetType().Name = "MessageBoxForm" AndAlso answered.Add(f) Then
                                             seen.Add(f.Text)
-                                            f.DialogResult = reply
+                                            f.DialogResult = DialogResult.OK
                                         End If
                                     Next
                                 End Sub
