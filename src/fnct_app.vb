@@ -436,7 +436,7 @@ clean_up:
             Ck_File_Update = -1     'OP file path not designated correctly - assumed downloaded
         Else
             Try
-                ts_dat_tim = FileDateTime(app_path & local_file).ToUniversalTime
+                ts_dat_tim = FileDateTime(app_path & local_file).ToUniversalTime.ToString(CultureInfo.InvariantCulture)
             Catch ex As Exception
                 reject_msg = ex.GetBaseException().Message
                 Ck_File_Update = -2

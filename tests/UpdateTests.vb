@@ -76,6 +76,14 @@ Public Class UpdateTests
         File.SetLastWriteTimeUtc(app_dir & "prog.bin", New Date(2026, 2, 1, 0, 0, 0, DateTimeKind.Utc))
         Assert.Equal(0L, Ck_File_Update("prog.bin", base, "app_update.zip"))
         Assert.Equal(-1L, Ck_File_Update("missing.bin", base, "app_update.zip"))
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            File.SetLastWriteTimeUtc(app_dir & "prog.bin", New Date(2025, 12, 30, 0, 0, 0, DateTimeKind.Utc))
+            Assert.Equal(12L, Ck_File_Update("prog.bin", base, "app_update.zip"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>
