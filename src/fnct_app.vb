@@ -447,14 +447,14 @@ clean_up:
                 response = http_client.SendAsync(request).Result
             Catch ex As Exception
                 reject_msg = ex.GetBaseException().Message
-                ts_days = -1
+                Ck_File_Update = -4     'Unable to reach the update server
                 GoTo end_check
             End Try
             Try
                 ck_ver = response.Content.Headers.GetValues("Last-Modified")(0)
             Catch ex As Exception
                 reject_msg = ex.GetBaseException().Message
-                ts_days = -2
+                Ck_File_Update = -5     'No Last-Modified header from the update server
                 GoTo end_check
             Finally
                 response.Dispose()
