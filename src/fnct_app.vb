@@ -1099,6 +1099,7 @@ chk_update:
                     'Update the Startup File
                     If update_zip_2 Then
                         rtrn = Await Get_File_Update("sm_startup.zip", app_root)
+                        If rtrn < 0 Then GoTo end_sub
                         update_str = "An Update For The StationManager Startup File Has Been Downloaded. " &
                         "It Will Become Effective The Next Time StationManager Is Started..."
                         Call MessageBox.Show(update_str, "Update Warning...", msg_ask_ok, msg_icon_info)
