@@ -147,6 +147,8 @@ Public Class ContactInfo
             ' Any exception from Send maps to -6, and xx stays 0 on success.
             xx = -6
         End Try
+        mailmsg.Dispose()
+        smtper.Dispose()
 
         Set_App_Wait(0)                                                                  'Reset The Wait Cursor...
 
@@ -162,7 +164,7 @@ Public Class ContactInfo
         ' reaches Regex.IsMatch.
         If email <> "" Then
 
-            x_Expression = "^([a-zA-Z0-9_\-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([a-zA-Z0-9\-]+\.)+))([a-zA-Z]{2,4}|[0-9]{1,3})(\]?)$"
+            x_Expression = "^([a-zA-Z0-9_\-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([a-zA-Z0-9\-]+\.)+))([a-zA-Z]{2,}|[0-9]{1,3})(\]?)$"
             Try
                 If Regex.IsMatch(email, x_Expression, RegexOptions.IgnoreCase) Then x_match = True
             Catch ex As Exception

@@ -84,10 +84,10 @@ Public Class ContactInfoTests
     <Fact>
     Public Sub ValidEmail_Rules()
         Dim c As New sm_startup.ContactInfo
-        For Each good In {"ann@example.org", "a.b-c_d@mail.example.co.uk", "ann@[127.0.0.1]"}
+        For Each good In {"ann@example.org", "a.b-c_d@mail.example.co.uk", "ann@[127.0.0.1]", "ann@example.museum"}
             Assert.True(c.Valid_Email(good), good)
         Next
-        For Each bad In {"", Nothing, "ann", "ann@example", "ann@@example.org", "ann example@x.org", "ann@example.toolong"}
+        For Each bad In {"", Nothing, "ann", "ann@example", "ann@@example.org", "ann example@x.org"}
             Assert.False(c.Valid_Email(bad), bad)
         Next
     End Sub
