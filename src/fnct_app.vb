@@ -287,7 +287,7 @@ clean_up:
         If InStr(1, lbl_str, "sales@vendor.example", vbTextCompare) Then
             Try
                 Const SW_SHOW As Integer = 1
-                fnct_win_api.ShellExecute(CInt(StartUp.Handle.ToInt32), "OPEN",
+                fnct_win_api.ShellExecute(StartUp.Handle.ToInt32, "OPEN",
                 http_order_pdf,
                     "", "", SW_SHOW)
             Catch : End Try
@@ -519,13 +519,13 @@ end_check:
     End Function
 
     Sub Show_Context_Menu(ByVal context_menu As ContextMenuStrip, ByVal sender As Object)
-        Dim show_dir As Short = 7
+        Dim show_dir As ToolStripDropDownDirection = ToolStripDropDownDirection.Default
         Dim p As Point = sender.pointtoscreen(New Point(sender.left, sender.top))
         p.X = p.X - sender.left + sender.width * 0.3
         p.Y = p.Y - sender.top + sender.height * 0.3
         Dim bounds As Rectangle = Screen.GetBounds(p)
         If p.X - bounds.X + context_menu.Width > bounds.Width Then
-            show_dir = 4
+            show_dir = ToolStripDropDownDirection.Left
         End If
         context_menu.Show(p, show_dir)
     End Sub
