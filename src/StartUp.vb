@@ -13,7 +13,7 @@ Public Class StartUp
     ''' </summary>
     Private Sub StartUp_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         Try
-            Shell(app_path & "sm_update.exe", 1)
+            Shell(app_path & update_exe, AppWinStyle.NormalFocus)
         Catch ex As Exception
         End Try
     End Sub
@@ -83,7 +83,7 @@ Public Class StartUp
             ' With Wait set to True and a timeout of -1, Shell returns 0 only once statman.exe has
             ' exited, and the form then closes. The arguments are update_ftp, licence name, cid,
             ' node count and opt, each followed by a line feed.
-            If Shell(app_path & "statman.exe /-lic" & Format(update_ftp, "") & lic_name & vbLf & lic_cid & vbLf & Format(lic.node_cnt, "") & vbLf & opt & vbLf, 1, True, -1) = 0 Then
+            If Shell(app_path & "statman.exe /-lic" & Format(update_ftp, "") & lic_name & vbLf & lic_cid & vbLf & Format(lic.node_cnt, "") & vbLf & opt & vbLf, AppWinStyle.NormalFocus, True, -1) = 0 Then
                 Me.Close()
             End If
         Catch ex As Exception
