@@ -1105,7 +1105,7 @@ chk_update:
                         Call MessageBox.Show(update_str, "Update Warning...", msg_ask_ok, msg_icon_info)
                     End If
                     If update_zip_1 Then
-                        rtrn = Await update_app_Update(update_app, app_root)
+                        rtrn = Await Get_App_Update(update_app, app_root)
                         If rtrn < 0 Then
                             GoTo end_sub
                         End If
@@ -1308,7 +1308,7 @@ end_sub1:
         Return rtrn
     End Function
 
-    Async Function update_app_Update(ByVal zip_file As String, ByVal update_path As String) As Task(Of Short)
+    Async Function Get_App_Update(ByVal zip_file As String, ByVal update_path As String) As Task(Of Short)
         Dim rtrn As Short = 0
         rtrn = Await Get_File_Update(zip_file, update_path)
         If rtrn >= 0 Then

@@ -87,11 +87,11 @@ Public Class UpdateTests
     End Sub
 
     <Fact>
-    Public Async Function UpdateAppUpdate_UnpacksOverTheProgramFolderKeepingBak() As Task
+    Public Async Function GetAppUpdate_UnpacksOverTheProgramFolderKeepingBak() As Task
         File.WriteAllText(app_dir & "data.txt", "old")
         File.Delete(app_dir & "data.txt.bak")
         files("app_update.zip") = Zip("data.txt", "new")
-        Assert.Equal(0S, Await update_app_Update("app_update.zip", base))
+        Assert.Equal(0S, Await Get_App_Update("app_update.zip", base))
         Assert.Equal("new", File.ReadAllText(app_dir & "data.txt"))
         Assert.Equal("old", File.ReadAllText(app_dir & "data.txt.bak"))
         Assert.False(File.Exists(app_dir & "app_update.zip"))
