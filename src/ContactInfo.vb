@@ -64,7 +64,7 @@ Public Class ContactInfo
     Public Function Compose_Email() As Int16
         Dim NL As String = vbNewLine
 
-        Dim xx As Integer = 0
+        Dim rtrn As Short = 0
 
         Dim x_user_email As String = "news@calritec.example"
         Dim x_user_smtp_pw As String = "<SMTP_PASSWORD>"
@@ -144,15 +144,15 @@ Public Class ContactInfo
         Catch ex As Exception
             MsgBox("An Error Occurred - Check Internet Connection And Try Again...",
                    vbCritical + vbOKOnly, "Email Error...")
-            ' Any exception from Send maps to -6, and xx stays 0 on success.
-            xx = -6
+            ' Any exception from Send maps to -6, and rtrn stays 0 on success.
+            rtrn = -6
         End Try
         mailmsg.Dispose()
         smtper.Dispose()
 
         Set_App_Wait(0)                                                                  'Reset The Wait Cursor...
 
-        Return CShort(xx)
+        Return rtrn
 
     End Function
 
