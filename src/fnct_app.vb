@@ -460,9 +460,8 @@ clean_up:
                 response.Dispose()
             End Try
             Try
-                ts_dat_tim = CStr(Date.Parse(ts_dat_tim, CultureInfo.InvariantCulture, DateTimeStyles.None))
-                ck_ver = CStr(Date.Parse(ck_ver, CultureInfo.InvariantCulture, DateTimeStyles.None))
-                ts_days = DateDiff(DateInterval.Day, CDate(ts_dat_tim), CDate(ck_ver), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                ts_days = DateDiff(DateInterval.Day, Date.Parse(ts_dat_tim, CultureInfo.InvariantCulture, DateTimeStyles.None),
+                    Date.Parse(ck_ver, CultureInfo.InvariantCulture, DateTimeStyles.None), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
             Catch ex As Exception  'Invalid Date
                 reject_msg = ex.GetBaseException().Message
                 ts_days = -3
